@@ -60,6 +60,7 @@ Public Class VISAExample
             'counter uses the Globally defined formatted I/O obeject, IO is defined
             ' as an IMessage obeject and is used by io_mgr as a return value.
             'add NULL to make format complete
+            connected = False
             Counter.IO = io_mgr.Open(addr, CType(-1, VisaComLib.AccessMode), -1, "")
             ' This is set only after Open succeeds, so the Catch blocks touch Counter.IO only when
             ' a session exists.
