@@ -287,9 +287,9 @@ Public Class VISAExample
             ' Reads the queue until it returns 0, showing one message box for each queued error.
             While errnum
                 flag = 1
-                msg = "Error in: " & msg & Chr(10)
-                msg = msg & "Error Number: " & Str(errnum) & Chr(10) & "Error Message: " & errstr
-                MsgBox(msg)
+                Dim errmsg As String = "Error in: " & msg & Chr(10)
+                errmsg = errmsg & "Error Number: " & Str(errnum) & Chr(10) & "Error Message: " & errstr
+                MsgBox(errmsg)
                 With Counter
                     .WriteString("SYSTem:ERRor?")
                     errstr = .ReadString
