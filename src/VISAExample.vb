@@ -78,7 +78,7 @@ Public Class VISAExample
             ' with the line feed last, InStr gives 10, so Remove(9, 1) drops that one character. A
             ' reply with no line feed makes InStr return 0, so Remove(-1, ...) throws and the
             ' Catch ends the program.
-            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, Chr(10)) - 1, Len(ReturnedData) - InStr(ReturnedData, Chr(10)) + 1)
+            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, vbLf) - 1, Len(ReturnedData) - InStr(ReturnedData, vbLf) + 1)
 
             ' InStr returns a position, or 0 when not found. Or-ing the two positions gives a
             ' nonzero value if either model string is present, and Option Strict Off lets that be
@@ -151,7 +151,7 @@ Public Class VISAExample
                 .WriteString("MEASure:VOLTage:TINTerval? (@1),(@2)")
                 ReturnedData = .ReadString
             End With
-            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, Chr(10)) - 1, Len(ReturnedData) - InStr(ReturnedData, Chr(10)) + 1)
+            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, vbLf) - 1, Len(ReturnedData) - InStr(ReturnedData, vbLf) + 1)
             Counter.IO.Timeout = 2000
             List1.Items.Add(ReturnedData)
 
@@ -182,7 +182,7 @@ Public Class VISAExample
                 .WriteString("READ?")
                 ReturnedData = .ReadString
             End With
-            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, Chr(10)) - 1, Len(ReturnedData) - InStr(ReturnedData, Chr(10)) + 1)
+            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, vbLf) - 1, Len(ReturnedData) - InStr(ReturnedData, vbLf) + 1)
             Counter.IO.Timeout = 2000
             List1.Items.Add(ReturnedData)
         Catch excpt As Exception
@@ -240,7 +240,7 @@ Public Class VISAExample
                 .WriteString("FETCh:FREQuency?")
                 ReturnedData = .ReadString
             End With
-            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, Chr(10)) - 1, Len(ReturnedData) - InStr(ReturnedData, Chr(10)) + 1)
+            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, vbLf) - 1, Len(ReturnedData) - InStr(ReturnedData, vbLf) + 1)
             List1.Items.Add("Frequency: " & ReturnedData)
             ' FETCH period here
             With Counter
@@ -248,7 +248,7 @@ Public Class VISAExample
                 ReturnedData = .ReadString
             End With
 
-            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, Chr(10)) - 1, Len(ReturnedData) - InStr(ReturnedData, Chr(10)) + 1)
+            ReturnedData = ReturnedData.Remove(InStr(ReturnedData, vbLf) - 1, Len(ReturnedData) - InStr(ReturnedData, vbLf) + 1)
             List1.Items.Add("Period: " & ReturnedData)
         Catch excpt As Exception
             MsgBox(excpt.ToString)
@@ -287,8 +287,8 @@ Public Class VISAExample
             ' Reads the queue until it returns 0, showing one message box for each queued error.
             While errnum
                 flag = 1
-                Dim errmsg As String = "Error in: " & msg & Chr(10)
-                errmsg = errmsg & "Error Number: " & Str(errnum) & Chr(10) & "Error Message: " & errstr
+                Dim errmsg As String = "Error in: " & msg & vbLf
+                errmsg = errmsg & "Error Number: " & Str(errnum) & vbLf & "Error Message: " & errstr
                 MsgBox(errmsg)
                 With Counter
                     .WriteString("SYSTem:ERRor?")
