@@ -283,10 +283,10 @@ Public Class VISAExample
             ' of 0 means the error queue is empty.
             errnum = Val(errstr)
 
-            Dim flag As Integer = 0
+            Dim errfound As Boolean = False
             ' Reads the queue until it returns 0, showing one message box for each queued error.
             While errnum
-                flag = 1
+                errfound = True
                 Dim errmsg As String = "Error in: " & msg & vbLf
                 errmsg = errmsg & "Error Number: " & Str(errnum) & vbLf & "Error Message: " & errstr
                 MsgBox(errmsg)
@@ -297,9 +297,9 @@ Public Class VISAExample
                 errnum = Val(errstr)
             End While
 
-            ' flag is set only if at least one error was read. In that case any error stops the
+            ' errfound is set only if at least one error was read. In that case any error stops the
             ' whole program.
-            If flag Then
+            If errfound Then
                 Counter.WriteString("*CLS")
                 Counter.IO.Close()
                 End
